@@ -46,12 +46,53 @@ Public Class Ribbon1
 
     End Sub
 
+    Private Sub Button1_Click(sender As Object, e As RibbonControlEventArgs) Handles Button1.Click
+        Try
+            ' The previous run's shapes, results and marks go first.
+            ResetSt()
+            IniSet()
+            InMain()
+            If iErr = 0 Then
+                Beam()
+            End If
+        Catch ex As Exception
+            MessageBox.Show("予期しないエラーが発生しました。[" & ex.Message & "]")
+        End Try
+    End Sub
+
     Private Sub Button2_Click(sender As Object, e As RibbonControlEventArgs) Handles Button2.Click
         Try
             ResetSt()
         Catch ex As Exception
             MessageBox.Show("予期しないエラーが発生しました。[" & ex.Message & "]")
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Returns Sheet1 to its state before a calculation and keeps the input: the shapes, the result
+    ''' cells (rows 60–119, columns D–J) and the OutCellErr marks go, and the font turns black again.
+    ''' </summary>
+    Private Sub ResetSt()
+        Dim ActiveSheet As Excel.Worksheet
+        Dim i, j As Integer
+
+        Globals.Sheet1.Select()
+        ActiveSheet = Globals.ThisWorkbook.Application.ActiveSheet
+        For i = ActiveSheet.Shapes.Count To 1 Step -1
+            ActiveSheet.Shapes.Item(i).Delete()
+        Next i
+        For i = 60 To 119
+            For j = 4 To 10
+                ActiveSheet.Cells(i, j).Value = ""
+            Next j
+        Next i
+        For i = 1 To 58
+            ActiveSheet.Cells(i, 10).Value = ""
+            ActiveSheet.Cells(i, 11).Value = ""
+            For j = 4 To 11
+                ActiveSheet.Cells(i, j).Font.Color = RGB(0, 0, 0)
+            Next j
+        Next i
     End Sub
 
     ''' <summary>
@@ -121,6 +162,38 @@ Public Class Ribbon1
         End Try
     End Sub
 
+    Private Sub InCntl()
+        Dim ActiveSheet As Excel.Worksheet
+        Dim n As Double
+
+        Globals.Sheet1.Select()
+        ActiveSheet = Globals.ThisWorkbook.Application.ActiveSheet
+        BeamName = Trim(ActiveSheet.Cells(5, 4).Value)   '部材名
+
+        InBuff = Trim(ActiveSheet.Cells(6, 4).Value)   '支持条件
+        If InBuff = "単純" Or InBuff = "片持" Then
+            SorC = InBuff
+        Else
+            OutCellErr(6, 4, "単純、片持のいずれかを指定して下さい。 ")
+        End If
+
+        InBuff = Trim(ActiveSheet.Cells(7, 4).Value)   '断面数
+        If Double.TryParse(InBuff, n) AndAlso n = Int(n) AndAlso n >= 1 AndAlso n <= MaxSec Then
+            nSec = n
+        Else
+            OutCellErr(7, 4, "1～" & MaxSec & "の整数を入力して下さい。 ")
+        End If
+
+        ' たわみ: 1 computes, writes and draws the deflection; 0 or empty does not.
+        InBuff = Trim(ActiveSheet.Cells(8, 4).Value)
+        If InBuff = "" Or InBuff = "0" Then
+            iDwgDisp = 0
+        ElseIf InBuff = "1" Then
+            iDwgDisp = 1
+        Else
+            OutCellErr(8, 4, "0 または 1 を入力して下さい。 ")
+        End If
+    End Sub
     Private Sub InMate()
         Dim ActiveSheet As Excel.Worksheet
 
@@ -1743,6 +1816,14 @@ Public Class Ribbon1
                 ActiveSheet.Cells(iRowDebug, j + 2).Value = A(i, j)
             Next j
         Next i
+    End Sub
+
+    ''' <summary>
+    ''' Shows Msg in a MessageBox and counts the error, so that Beam writes and draws nothing after it.
+    ''' </summary>
+    Private Sub ErrMsg(ByVal Msg As String)
+        MessageBox.Show(Msg)
+        iErr = iErr + 1
     End Sub
 
     ''' <summary>
