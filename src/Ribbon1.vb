@@ -697,7 +697,8 @@ Public Class Ribbon1
             If kk1 < PtQy(j) Then
                 kk1 = PtQy(j)
                 MptQy(1) = j
-            ElseIf kk2 > PtQy(j) Then
+            End If
+            If kk2 > PtQy(j) Then
                 kk2 = PtQy(j)
                 MptQy(2) = j
             End If
@@ -830,7 +831,8 @@ Public Class Ribbon1
             If kk1 < PtMz(j) Then
                 kk1 = PtMz(j)
                 MptMz(1) = j
-            ElseIf kk2 > PtMz(j) Then
+            End If
+            If kk2 > PtMz(j) Then
                 kk2 = PtMz(j)
                 MptMz(2) = j
             End If
@@ -922,7 +924,8 @@ Public Class Ribbon1
             If kk1 < PtDisp(j) Then
                 kk1 = PtDisp(j)
                 MptDisp(1) = j
-            ElseIf kk2 > PtDisp(j) Then
+            End If
+            If kk2 > PtDisp(j) Then
                 kk2 = PtDisp(j)
                 MptDisp(2) = j
             End If
@@ -953,7 +956,7 @@ Public Class Ribbon1
                             Buff(1) = Math.Abs(PyFld(1, j)) / 1000
                             Buff(2) = Math.Abs(PyFld(2, j)) / 1000
                         ElseIf nCFld(3, j) = 2 Then                         '■1Jun2006
-                            Buff(1) = Math.Abs(PyFld(1, j)) / 1000000
+                            Buff(1) = Math.Abs(MzFld(j)) / 1000000
                             Buff(2) = Math.Abs(PyFld(2, j)) / 1000000
                         Else
                             Buff(1) = Math.Abs(PyFld(1, j))
