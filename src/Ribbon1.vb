@@ -441,14 +441,14 @@ Public Class Ribbon1
     End Sub
 
     Private Sub LdModify()
-        Dim Pyi, Mzi, xBi, xEi As Double
-        Dim ErrMsg As String
+        Dim Pyi, Pyj, xBi, xEi As Double
+        Dim Msg As String
 
         For j As Integer = 1 To nFld
             Pyi = FFld(1, j)
-            ' For a distributed load, Mzi holds FFld(3), the end intensity, and it is stored in
+            ' For a distributed load, Pyj holds FFld(3), the end intensity, and it is stored in
             ' PyFld(2). For a moment load, the moment value is FFld(1).
-            Mzi = FFld(3, j)
+            Pyj = FFld(3, j)
             xBi = FFld(2, j)
             xEi = FFld(4, j)
             If nCFld(6, j) = 0 Then     'Measure of Length
@@ -460,18 +460,18 @@ Public Class Ribbon1
                 xFld(1, j) = SpanL * xBi
                 xFld(2, j) = SpanL * xEi
             End If
-            ErrMsg = "荷重載荷位置が部材範囲外です。荷重番号："
+            Msg = "荷重載荷位置が部材範囲外です。荷重番号："
             If xFld(1, j) < 0 Then
-                Me.ErrMsg(ErrMsg & Str(j) & " のデータです。")
+                ErrMsg(Msg & Str(j) & " のデータです。")
             End If
             If xFld(1, j) > SpanL Then
-                Me.ErrMsg(ErrMsg & Str(j) & " のデータです。")
+                ErrMsg(Msg & Str(j) & " のデータです。")
             End If
             If xFld(2, j) < 0 Then
-                Me.ErrMsg(ErrMsg & Str(j) & "のデータです。")
+                ErrMsg(Msg & Str(j) & "のデータです。")
             End If
             If xFld(2, j) > SpanL Then
-                Me.ErrMsg(ErrMsg & Str(j) & " のデータです。")
+                ErrMsg(Msg & Str(j) & " のデータです。")
             End If
 
             If nCFld(3, j) = 1 Then
@@ -480,7 +480,7 @@ Public Class Ribbon1
                 MzFld(j) = Pyi
             ElseIf nCFld(3, j) = 3 Then
                 PyFld(1, j) = Pyi
-                PyFld(2, j) = Mzi
+                PyFld(2, j) = Pyj
             End If
         Next j
     End Sub
