@@ -1370,7 +1370,7 @@ Public Class Ribbon1
             ElseIf nCFld(3, j) = 2 Then
                 Xcx = (xFld(1, j) / Scale(1) + Xo) / Dtpp
                 Yb2 = (-Yo) / Dtpp
-                Yb = 28.346464F
+                Yb = 10 / Dtpp
 
                 With ActiveSheet.Shapes.AddShape(MsoAutoShapeType.msoShapeOval, Xcx - 0.5, Yb2 - 0.5, 1, 1)
                     .Line.Weight = 1
@@ -1468,8 +1468,8 @@ Public Class Ribbon1
             X1(j) = Xx(j) / Dtpp : Y1(j) = -Yy(j) / Dtpp
         Next j
 
-        Yb1 = Y1(1) + 42.519695F
-        Yb2 = Y1(1) + 56.69293F
+        Yb1 = Y1(1) + 15 / Dtpp
+        Yb2 = Y1(1) + 20 / Dtpp
 
         For j = 1 To nNod
             ' End nodes get the longer tick down to the overall-span dimension line. Interior
