@@ -34,7 +34,7 @@ Public Class Ribbon1
     Dim FFld(4, MaxFl), PxFld(2, MaxFl), PyFld(2, MaxFl), MzFld(MaxFl), xFld(2, MaxFl) As Double
     Dim Stress(6), PtX(MaxPt) As Double
     Dim PtIz(MaxPt), PtQy(MaxPt), PtMz(MaxPt), PtDisp(MaxPt), PtMzB(MaxPt, MaxPt) As Double
-    Dim PtJoint(MaxSec - 1) As Object
+    Dim PtJoint(MaxSec - 1) As Integer
     Dim MptQy(2), MptMz(2), MptDisp(2) As Integer
     Dim SumFy, SumIfy, SumLdy As Double
     Dim iRowCal, iRowDebug As Integer
@@ -1155,7 +1155,7 @@ Public Class Ribbon1
         End With
         ' The frame box spans 129 across and 60 down. Each panel is 68.4 below the one before,
         ' which leaves a gap of 8.4 between boxes.
-        Dim X2(2), Y2(2) As Object
+        Dim X2(2), Y2(2) As Double
         X2(1) = -29
         Y2(1) = -37
         X2(2) = X2(1) + 129
