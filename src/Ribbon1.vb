@@ -486,7 +486,7 @@ Public Class Ribbon1
     End Sub
 
     Private Sub DesisionPoint()
-        Dim i, j, k, l, m, kk1, kk2, iQ, jQ As Integer
+        Dim i, j, k, l, m, nSwap, jm, iQ, jQ As Integer
         Dim PBuff(2) As Integer
         Dim Hh As Double
         PBuff(1) = -1
@@ -539,15 +539,15 @@ Public Class Ribbon1
             m = m / 2
             k = nPt - m
             Do
-                kk1 = 0
+                nSwap = 0
                 For j = 1 To k
-                    kk2 = j + m
-                    If PtX(j) > PtX(kk2) Then
-                        DSwap(PtX(j), PtX(kk2))
-                        kk1 = kk1 + 1
+                    jm = j + m
+                    If PtX(j) > PtX(jm) Then
+                        DSwap(PtX(j), PtX(jm))
+                        nSwap = nSwap + 1
                     End If
                 Next j
-            Loop While kk1 > 0
+            Loop While nSwap > 0
         Loop
 
         For i = 1 To nPt
@@ -575,7 +575,7 @@ Public Class Ribbon1
     Private Sub CalQy(ByVal SorC As String)
         Dim i, j As Integer
         Dim Pyi, Pyj, a, ao, bo, Area, c, Io, Xii, Xjj, xo As Double
-        Dim kk1, kk2 As Double
+        Dim MaxVal, MinVal As Double
         ' Only "単純" and "片持" are handled; for any other SorC, PtQy stays zero.
         If SorC = "単純" Then
             '   (1) for single force
@@ -691,15 +691,15 @@ Public Class Ribbon1
         ' SumLdy is the total vertical load: point loads plus the areas of distributed loads.
         ' Moment loads add nothing to it.
         SumLdy = SumFy + SumIfy
-        kk1 = -999999999.9999999
-        kk2 = 999999999.9999999
+        MaxVal = -999999999.9999999
+        MinVal = 999999999.9999999
         For j = 1 To nPt
-            If kk1 < PtQy(j) Then
-                kk1 = PtQy(j)
+            If MaxVal < PtQy(j) Then
+                MaxVal = PtQy(j)
                 MptQy(1) = j
             End If
-            If kk2 > PtQy(j) Then
-                kk2 = PtQy(j)
+            If MinVal > PtQy(j) Then
+                MinVal = PtQy(j)
                 MptQy(2) = j
             End If
         Next j
@@ -708,7 +708,7 @@ Public Class Ribbon1
     Private Sub CalMz(ByVal SorC As String)
         Dim i, j As Integer
         Dim Pyi, Pyj, a, ao, bo, Area, c, Io, Xii, Xjj, Mzi, xo As Double
-        Dim kk1, kk2 As Double
+        Dim MaxVal, MinVal As Double
 
         If SorC = "単純" Then
             '   (1) for single force
@@ -825,15 +825,15 @@ Public Class Ribbon1
             Next
         End If
 
-        kk1 = -999999999.9999999
-        kk2 = 999999999.9999999
+        MaxVal = -999999999.9999999
+        MinVal = 999999999.9999999
         For j = 1 To nPt
-            If kk1 < PtMz(j) Then
-                kk1 = PtMz(j)
+            If MaxVal < PtMz(j) Then
+                MaxVal = PtMz(j)
                 MptMz(1) = j
             End If
-            If kk2 > PtMz(j) Then
-                kk2 = PtMz(j)
+            If MinVal > PtMz(j) Then
+                MinVal = PtMz(j)
                 MptMz(2) = j
             End If
         Next j
@@ -845,7 +845,7 @@ Public Class Ribbon1
         Dim i, j As Integer
         Dim ao, bo As Double
         Dim L1, Mi, Mizi, Mj, Mjzi, Xi, Xj As Double
-        Dim kk1, kk2 As Double
+        Dim MaxVal, MinVal As Double
 
         DumpOut1D("in CalDy PtX =", PtX, nPt)
         DumpOut1D("in CalDy PtIz =", PtIz, nPt)
@@ -917,16 +917,16 @@ Public Class Ribbon1
             Next i
         End If
 
-        kk1 = -999999999.9999999
-        kk2 = 999999999.9999999
+        MaxVal = -999999999.9999999
+        MinVal = 999999999.9999999
 
         For j = 1 To nPt
-            If kk1 < PtDisp(j) Then
-                kk1 = PtDisp(j)
+            If MaxVal < PtDisp(j) Then
+                MaxVal = PtDisp(j)
                 MptDisp(1) = j
             End If
-            If kk2 > PtDisp(j) Then
-                kk2 = PtDisp(j)
+            If MinVal > PtDisp(j) Then
+                MinVal = PtDisp(j)
                 MptDisp(2) = j
             End If
         Next j
