@@ -203,8 +203,8 @@ Public Class Ribbon1
         ActiveSheet = Globals.ThisWorkbook.Application.ActiveSheet
         InBuff = Trim(ActiveSheet.Cells(11, 4).Value)   'Young率
         If InBuff <> "" Then
-            Dim i As Double
-            If Double.TryParse(InBuff, i) Then
+            Dim n As Double
+            If Double.TryParse(InBuff, n) Then
                 EMat = Val(InBuff)
                 ' EMat must be positive; CalDy divides by EMat * PtIz.
                 If EMat < Eps Then
